@@ -459,6 +459,8 @@ Partial Public Class mFrmH0543MTA
 
         End With
 
+        ' Mono ignores Close on a disabled form, and the designer disables this one.
+        Me.Enabled = True
         Me.Close()
 
     End Sub
