@@ -6,6 +6,7 @@ Imports Oracle.DataAccess.Client
 ''' <summary>
 ''' Runs the program as its Sub Main does, with the steps of a script played one a timer tick
 ''' inside its message loops, so that a step may open a modal window that a later step answers.
+''' Message boxes are read into mlstMsg and closed; F1 ends the program when the steps run out.
 ''' </summary>
 Public Module AppDriver
 
@@ -13,6 +14,7 @@ Public Module AppDriver
     Public ReadOnly gstrDir As String = Application.StartupPath
     Private mqueSteps As Queue(Of Action)
     Public mlstMsg As New List(Of String)
+    Private mexStep As Exception
 
     ''' <summary>
     ''' Fresh shared objects, settings and screen definition, as on a first start.
@@ -23,15 +25,15 @@ Public Module AppDriver
         gobjTaxmf = New clsTAXMF : gobjKAKHN = New clsKAKHN : gFrmMs_Get = New clsFrmMs_Get
         gFrmプリント範囲 = New Frmプリント範囲
         mcnnMate = New OracleConnection : gdtbMain = New DataTable
+        gstrPrinterNm = ""
         mlstMsg.Clear()
-        File.Delete(Path.Combine(gstrDir, "INI", "H0543MTA_価格変更確認.xml"))
+        mexStep = Nothing
         Directory.CreateDirectory(Path.Combine(gstrDir, "INI"))
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "INI", "H0543MTA_初期設定.xml"), Path.Combine(gstrDir, "INI", "H0543MTA_初期設定.xml"), True)
+        File.Delete(Path.Combine(gstrDir, "INI", "H0543MTA_価格変更確認.xml"))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "INI", "H0543MTA_初期設定.xml"),
+                  Path.Combine(gstrDir, "INI", "H0543MTA_初期設定.xml"), True)
     End Sub
 
-    ''' <summary>
-    ''' Starts the program and plays the steps; F1 ends it when the steps run out.
-    ''' </summary>
     Public Sub subRun(ByVal ParamArray stepList() As Action)
         Dim exError As Exception = Nothing
         Dim thr As New Threading.Thread(
@@ -39,7 +41,7 @@ Public Module AppDriver
                 Try
                     subReset()
                     mqueSteps = New Queue(Of Action)(stepList)
-                    Using tmr As New Timer With {.Interval = 150}
+                    Using tmr As New Timer With {.Interval = 200}
                         AddHandler tmr.Tick, AddressOf subTick
                         tmr.Start()
                         mFrmH0543MTA.Main()
@@ -52,25 +54,41 @@ Public Module AppDriver
         thr.Start()
         thr.Join()
         If exError IsNot Nothing Then Throw New Exception("run failed", exError)
+        If mexStep IsNot Nothing Then Throw New Exception("step failed", mexStep)
     End Sub
 
     Private Sub subTick(ByVal sender As Object, ByVal e As EventArgs)
-        Dim frm As Form = Nothing
-        For Each f As Form In Application.OpenForms
-            frm = f
-        Next
+        Dim frm As Form = fncTop()
         If frm Is Nothing OrElse gFrmプリント範囲 Is Nothing OrElse Not gFrmプリント範囲.Visible Then Exit Sub
         If frm.GetType().Name = "MessageBoxForm" Then
             mlstMsg.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
             frm.Close()
-            Exit Sub
-        End If
-        If mqueSteps.Count > 0 Then
-            mqueSteps.Dequeue()()
+        ElseIf mqueSteps.Count > 0 Then
+            ' Run from the message queue: a timer does not tick again while its own handler runs.
+            Dim actStep As Action = mqueSteps.Dequeue()
+            gFrmプリント範囲.BeginInvoke(
+                Sub()
+                    Try
+                        actStep()
+                    Catch ex As Exception
+                        If mexStep Is Nothing Then mexStep = ex
+                    End Try
+                End Sub)
         ElseIf frm Is gFrmプリント範囲 Then
-            subKey(Keys.F1)
+            gFrmプリント範囲.BeginInvoke(Sub() subKey(Keys.F1))
+        Else
+            frm.Close()
         End If
     End Sub
+
+    Public Function fncTop() As Form
+        Dim frm As Form = Form.ActiveForm
+        If frm IsNot Nothing Then Return frm
+        For Each f As Form In Application.OpenForms
+            frm = f
+        Next
+        Return frm
+    End Function
 
     ''' <summary>
     ''' A key pressed on the range screen.
@@ -79,6 +97,27 @@ Public Module AppDriver
         GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance) _
             .Invoke(gFrmプリント範囲, {New KeyEventArgs(key)})
     End Sub
+
+    ''' <summary>
+    ''' Answers the window on top: the text goes into its file name box or its entry box, then its
+    ''' accept button is pressed.
+    ''' </summary>
+    Public Sub subAnswer(ByVal strText As String)
+        Dim frm As Form = fncTop()
+        Dim ctlBox As Control = fncFind(frm, Function(c) TypeOf c Is ComboBox AndAlso c.Text.Contains("_" & gstrPGMID & "."))
+        If ctlBox Is Nothing Then ctlBox = fncFind(frm, Function(c) TypeOf c Is TextBox)
+        ctlBox.Text = strText
+        CType(frm.AcceptButton, Button).PerformClick()
+    End Sub
+
+    Public Function fncFind(ByVal ctlParent As Control, ByVal fncMatch As Func(Of Control, Boolean)) As Control
+        For Each c As Control In ctlParent.Controls
+            If fncMatch(c) Then Return c
+            Dim ctlFound As Control = fncFind(c, fncMatch)
+            If ctlFound IsNot Nothing Then Return ctlFound
+        Next
+        Return Nothing
+    End Function
 
     Public Sub subSQL(ByVal strSQL As String)
         Using cnn As New OracleConnection("User Id=h0543;Password=h0543;Data Source=localhost:5432/h0543")
