@@ -217,11 +217,9 @@ Public Class Frmプリント範囲
             glngIni担当者 = CLng(strTanto)
             CntHP.mcntHP_NAME(8) = Format(glngIni担当者, "00000")
             CntHP.mcntHP_Disp()
-            CntFP.mcntFPstrMsg = ""
         Else
-            CntFP.mcntFPstrMsg = "担当者 " & strTanto & " は登録されていません。"
+            MsgBox("担当者 " & strTanto & " は登録されていません。")
         End If
-        CntFP.cntsubFP_Disp(5)
     End Sub
 #End Region
 
