@@ -1,3 +1,4 @@
+Imports System.Linq
 Imports System.Reflection
 Imports Oracle.DataAccess.Client
 
@@ -15,6 +16,9 @@ Public Module AppDriver
     Private mqueSteps As Queue(Of Action)
     Public mlstMsg As New List(Of String)
     Private mexStep As Exception
+    Private mintRunning As Integer
+    Private mswRun As Diagnostics.Stopwatch
+    Private mdicWait As New Dictionary(Of Action, String)
 
     ''' <summary>
     ''' Fresh shared objects, settings and screen definition, as on a first start.
@@ -28,6 +32,8 @@ Public Module AppDriver
         gstrPrinterNm = ""
         mlstMsg.Clear()
         mexStep = Nothing
+        mintRunning = 0
+        mswRun = Diagnostics.Stopwatch.StartNew()
         Directory.CreateDirectory(Path.Combine(gstrDir, "INI"))
         File.Delete(Path.Combine(gstrDir, "INI", "H0543MTA_価格変更確認.xml"))
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "INI", "H0543MTA_初期設定.xml"),
@@ -60,12 +66,25 @@ Public Module AppDriver
     Private Sub subTick(ByVal sender As Object, ByVal e As EventArgs)
         Dim frm As Form = fncTop()
         If frm Is Nothing OrElse gFrmプリント範囲 Is Nothing OrElse Not gFrmプリント範囲.Visible Then Exit Sub
+        If mswRun.Elapsed.TotalSeconds > 40 Then
+            ' Stuck: record it, drop the steps and close the windows from the top.
+            If mexStep Is Nothing Then mexStep = New TimeoutException("steps left: " & mqueSteps.Count)
+            mqueSteps.Clear()
+        End If
         If frm.GetType().Name = "MessageBoxForm" Then
             mlstMsg.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
             frm.Close()
         ElseIf mqueSteps.Count > 0 Then
-            ' Run from the message queue: a timer does not tick again while its own handler runs.
+            ' A step waits for the window it names: by default the range screen, "*" any other.
+            Dim strWait As String = ""
+            If mdicWait.ContainsKey(mqueSteps.Peek()) Then strWait = mdicWait(mqueSteps.Peek())
+            ' A step on the range screen also waits until the steps before it have returned.
+            If strWait = "" AndAlso (frm IsNot gFrmプリント範囲 OrElse mintRunning > 0) Then Exit Sub
+            If strWait = "*" AndAlso frm Is gFrmプリント範囲 Then Exit Sub
+            If strWait <> "" AndAlso strWait <> "*" AndAlso frm.GetType().Name <> strWait Then Exit Sub
             Dim actStep As Action = mqueSteps.Dequeue()
+            mintRunning += 1
+            ' Run from the message queue: a timer does not tick again while its own handler runs.
             gFrmプリント範囲.BeginInvoke(
                 Sub()
                     Try
@@ -73,21 +92,39 @@ Public Module AppDriver
                     Catch ex As Exception
                         If mexStep Is Nothing Then mexStep = ex
                     End Try
+                    mintRunning -= 1
                 End Sub)
-        ElseIf frm Is gFrmプリント範囲 Then
+        ElseIf frm Is gFrmプリント範囲 AndAlso mintRunning = 0 Then
             gFrmプリント範囲.BeginInvoke(Sub() subKey(Keys.F1))
         Else
             frm.Close()
         End If
     End Sub
 
+    ''' <summary>
+    ''' The window on top: the last one opened, or the active one where that is not listed (the
+    ''' file dialog).
+    ''' </summary>
     Public Function fncTop() As Form
-        Dim frm As Form = Form.ActiveForm
-        If frm IsNot Nothing Then Return frm
+        Dim frm As Form = Nothing
         For Each f As Form In Application.OpenForms
             frm = f
         Next
+        Dim frmActive As Form = Form.ActiveForm
+        If frmActive IsNot Nothing AndAlso frmActive.Visible AndAlso Not Application.OpenForms.Cast(Of Form).Contains(frmActive) Then Return frmActive
         Return frm
+    End Function
+
+    ''' <summary>
+    ''' A step that waits until the window on top is of that class ("*": any but the range screen).
+    ''' </summary>
+    Public Function fncOn(ByVal strForm As String, ByVal actStep As Action) As Action
+        mdicWait(actStep) = strForm
+        Return actStep
+    End Function
+
+    Public Function fncAnswer(ByVal strText As String) As Action
+        Return fncOn("*", Sub() subAnswer(strText))
     End Function
 
     ''' <summary>

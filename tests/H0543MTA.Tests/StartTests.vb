@@ -22,10 +22,10 @@ Public Class StartTests
         subSeed()
         Dim strStaff As String = "", strRefused As String = ""
         subRun(Sub() subKey(Keys.F1 Or Keys.Shift),
-               Sub() subAnswer("123"),
+               fncAnswer("123"),
                Sub() strStaff = gFrmプリント範囲.CntHP.mcntHP_NAME(8),
                Sub() subKey(Keys.F1 Or Keys.Shift),
-               Sub() subAnswer("999"),
+               fncAnswer("999"),
                Sub() strRefused = gFrmプリント範囲.CntHP.mcntHP_NAME(8) & " " & String.Join("", mlstMsg))
         Assert.Equal("00123", strStaff)
         Assert.Equal("00123 担当者 999 は登録されていません。", strRefused)
