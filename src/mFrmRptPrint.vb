@@ -62,6 +62,10 @@ Public Class mFrmRptPrint
         Call subPage_Make()
         Select Case gintPrintType
             Case 1
+                ' Mono's preview draws a landscape page upright, so the preview gets a paper as
+                ' wide as A4 is long.
+                mprdDoc.DefaultPageSettings.Landscape = False
+                mprdDoc.DefaultPageSettings.PaperSize = New PaperSize("A4", mintPageW, mintPageH)
                 mnudPage.Maximum = mbmpPage.Count
                 mppcPreview.Document = mprdDoc
             Case 2
