@@ -10,7 +10,7 @@ Public Class clsMaster
     ''' <summary>
     ''' Runs strSQL with the parameters given as name, value pairs; Nothing on an error.
     ''' </summary>
-    Protected Function fncSQL_Table_Get(ByVal strSQL As String, ByVal ParamArray objParam() As Object) As DataTable
+    Public Function fncSQL_Table_Get(ByVal strSQL As String, ByVal ParamArray objParam() As Object) As DataTable
         Dim dtbTable As New DataTable
         Try
             Dim cmd As New OracleCommand(strSQL, mcnnMate)

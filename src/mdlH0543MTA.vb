@@ -210,12 +210,9 @@ Public Module mdlH0543MTA
     End Function
 
     Private Function fncName_Get(ByVal strSQL As String, ByVal intCd As Integer) As String
-        Dim cmd As New OracleCommand(strSQL, mcnnMate)
-        cmd.Parameters.Add("KAISYA", gintIni会社)
-        cmd.Parameters.Add("CD", intCd)
-        Dim objNm As Object = cmd.ExecuteScalar()
-        If objNm Is Nothing OrElse IsDBNull(objNm) Then Return ""
-        Return CStr(objNm).TrimEnd()
+        Dim dtbTable As DataTable = gobjTenpo.fncSQL_Table_Get(strSQL, "KAISYA", gintIni会社, "CD", intCd)
+        If dtbTable Is Nothing OrElse dtbTable.Rows.Count = 0 Then Return ""
+        Return CStr(dtbTable.Rows(0)(0)).TrimEnd()
     End Function
 #End Region
 
