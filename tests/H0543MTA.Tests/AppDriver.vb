@@ -102,13 +102,13 @@ Public Module AppDriver
     End Sub
 
     ''' <summary>
-    ''' The window on top: the last one opened, or the active one where that is not listed (the
-    ''' file dialog).
+    ''' The window on top: the last one opened and shown, or the active one where that is not
+    ''' listed (the file dialog). Mono's print controller leaves its status form open but hidden.
     ''' </summary>
     Public Function fncTop() As Form
         Dim frm As Form = Nothing
         For Each f As Form In Application.OpenForms
-            frm = f
+            If f.Visible Then frm = f
         Next
         Dim frmActive As Form = Form.ActiveForm
         If frmActive IsNot Nothing AndAlso frmActive.Visible AndAlso Not Application.OpenForms.Cast(Of Form).Contains(frmActive) Then Return frmActive
