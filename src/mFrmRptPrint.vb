@@ -46,7 +46,7 @@ Public Class mFrmRptPrint
         pnlTool.Controls.AddRange(New Control() {lblPage, mnudPage, btnClose})
 
         mppcPreview.Dock = DockStyle.Fill
-        mppcPreview.AutoZoom = True
+        mppcPreview.AutoZoom = False
         Me.Controls.Add(mppcPreview)
         Me.Controls.Add(pnlTool)
 
@@ -67,6 +67,10 @@ Public Class mFrmRptPrint
                 mprdDoc.DefaultPageSettings.Landscape = False
                 mprdDoc.DefaultPageSettings.PaperSize = New PaperSize("A4", mintPageW, mintPageH)
                 mnudPage.Maximum = mbmpPage.Count
+                ' One page at a time (Mono shows Rows + 1 rows of pages), zoomed to the preview's
+                ' width less its scroll bar and its padding of 8 on each side; the rest scrolls.
+                mppcPreview.Rows = 0
+                mppcPreview.Zoom = (mppcPreview.ClientSize.Width - SystemInformation.VerticalScrollBarWidth - 16) / mintPageW
                 mppcPreview.Document = mprdDoc
             Case 2
                 If gstrPrinterNm.Trim <> "" Then mprdDoc.PrinterSettings.PrinterName = gstrPrinterNm.Trim

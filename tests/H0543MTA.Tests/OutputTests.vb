@@ -96,10 +96,12 @@ Public Class OutputTests
                    Dim frm As Form = fncTop()
                    Dim ppc As PrintPreviewControl = CType(fncFind(frm, Function(c) TypeOf c Is PrintPreviewControl), PrintPreviewControl)
                    Dim nud As NumericUpDown = CType(fncFind(frm, Function(c) TypeOf c Is NumericUpDown), NumericUpDown)
-                   strState = frm.GetType().Name & " " & gintPrintType & " " & nud.Maximum & " " & (ppc.Document IsNot Nothing)
+                   ' One page shown, as wide as the preview less its scroll bar and padding.
+                   strState = frm.GetType().Name & " " & gintPrintType & " " & nud.Maximum & " " & (ppc.Document IsNot Nothing) &
+                              " " & ppc.Rows & " " & CInt(ppc.Zoom * 1169 + SystemInformation.VerticalScrollBarWidth + 16 - ppc.ClientSize.Width)
                    frm.Close()
                End Sub))
-        Assert.Equal("mFrmRptPrint 1 2 True", strState)
+        Assert.Equal("mFrmRptPrint 1 2 True 0 0", strState)
     End Sub
 
     <Fact>
