@@ -67,9 +67,10 @@ Public Class mFrmRptPrint
                 mprdDoc.DefaultPageSettings.Landscape = False
                 mprdDoc.DefaultPageSettings.PaperSize = New PaperSize("A4", mintPageW, mintPageH)
                 mnudPage.Maximum = mbmpPage.Count
-                ' One page at a time (Mono shows Rows + 1 rows of pages), zoomed to the preview's
-                ' width less its scroll bar and its padding of 8 on each side; the rest scrolls.
-                mppcPreview.Rows = 0
+                ' One page at a time, zoomed to the preview's width less its scroll bar and its
+                ' padding of 8 on each side; the rest scrolls. Only Mono shows Rows + 1 rows of
+                ' pages and takes Rows = 0; .NET Framework keeps its default of 1.
+                If Type.GetType("Mono.Runtime") IsNot Nothing Then mppcPreview.Rows = 0
                 mppcPreview.Zoom = (mppcPreview.ClientSize.Width - SystemInformation.VerticalScrollBarWidth - 16) / mintPageW
                 mppcPreview.Document = mprdDoc
             Case 2
