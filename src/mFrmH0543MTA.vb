@@ -1803,7 +1803,7 @@ Partial Public Class mFrmH0543MTA
 
     Private Sub gFrmプリント範囲_Out(ByVal e As Integer)
 
-        ' A new report form is created for each function key event and dropped after it has been
+        ' A new report form is created for each function key event and disposed after it has been
         ' shown once.
         Dim FrmRptPreView As New mFrmRptPrint
         Dim intRet As Integer
@@ -1826,6 +1826,7 @@ Partial Public Class mFrmH0543MTA
             Case 17
                 FrmSetei = New FrmH0543MTA_設定
                 FrmSetei.ShowDialog()
+                FrmSetei.Dispose()
                 FrmSetei = Nothing
                 gFrmプリント範囲.CntFP.cntsubFP_Disp(1)
 
@@ -1843,6 +1844,7 @@ Partial Public Class mFrmH0543MTA
                         ' preview, 2 for direct print, 3 for PDF.
                         gintPrintType = 1
                         FrmRptPreView.ShowDialog()
+                        FrmRptPreView.Dispose()
                         FrmRptPreView = Nothing
                     End If
                 End If
@@ -1859,6 +1861,7 @@ Partial Public Class mFrmH0543MTA
                         gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
                         gFrmプリント範囲.CntFP.Refresh()
                         FrmRptPreView.ShowDialog()
+                        FrmRptPreView.Dispose()
                         FrmRptPreView = Nothing
                         With gobjCommDB
                             If .FncGET_MSG(25, 25) = True Then
@@ -1884,6 +1887,7 @@ Partial Public Class mFrmH0543MTA
                         If intRet = 0 Then
                             gintPrintType = 3
                             FrmRptPreView.ShowDialog()
+                            FrmRptPreView.Dispose()
                             FrmRptPreView = Nothing
                         End If
                     Else
