@@ -471,12 +471,12 @@ Partial Public Class mFrmH0543MTA
 
     Private Sub subCommand_処理()
         ' An empty first command field gives process type 0.
-        If gudtCommandData(1).mstrConnand = "" Then
+        If gudtCommandData(1).mstrCommand = "" Then
             gint処理タイプ = 0
         Else
             ' Val reads leading digits and stops at the first other character, so "2" and "2x"
             ' both give 2, and a non-numeric value gives 0.
-            gint処理タイプ = Val(gudtCommandData(1).mstrConnand)
+            gint処理タイプ = Val(gudtCommandData(1).mstrCommand)
         End If
     End Sub
 
@@ -1206,15 +1206,15 @@ Partial Public Class mFrmH0543MTA
 
             Select Case intI
                 Case 0
-                    gudtCommandData(1).mstrConnand = strData(0)
+                    gudtCommandData(1).mstrCommand = strData(0)
                 Case 1
-                    gudtCommandData(2).mstrConnand = strData(1)
+                    gudtCommandData(2).mstrCommand = strData(1)
                 Case 2
-                    gudtCommandData(3).mstrConnand = strData(2)
+                    gudtCommandData(3).mstrCommand = strData(2)
                 Case 3
-                    gudtCommandData(4).mstrConnand = strData(3)
+                    gudtCommandData(4).mstrCommand = strData(3)
                 Case 4
-                    gudtCommandData(5).mstrConnand = strData(4)
+                    gudtCommandData(5).mstrCommand = strData(4)
             End Select
 
         Next

@@ -129,7 +129,7 @@ Public Module mdlH0543MTA
     End Structure
 
     Public Structure udtCommandData
-        Dim mstrConnand As String
+        Dim mstrCommand As String
     End Structure
 
     ''' <summary>
