@@ -1382,10 +1382,10 @@ Partial Public Class mFrmH0543MTA
 
             If .txt委託To.Visible = True Then
                 gintCdS = .txt委託From.Text
-                gintcdE = .txt委託To.Text
+                gintCdE = .txt委託To.Text
             Else
                 gintCdS = .txt委託From.Text
-                gintcdE = gintCdS
+                gintCdE = gintCdS
             End If
 
             If .txt年月日To.Visible = True Then
@@ -1535,7 +1535,7 @@ Partial Public Class mFrmH0543MTA
             If gudt項目Data(13).mintFlag = 1 Then
                 .mblnCd_Where = True
                 .mintCdS = gintCdS
-                .mintCdE = gintcdE
+                .mintCdE = gintCdE
             End If
 
             If gudt項目Data(20).mintFlag = 1 Then
