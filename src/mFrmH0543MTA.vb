@@ -1278,22 +1278,22 @@ Partial Public Class mFrmH0543MTA
     Public Function fncSQL_DataTable_EXEC(ByVal strSQL As String, _
                                            ByRef dtbTable As DataTable) As Boolean
         Dim blnRet As Boolean = True
-        Dim drReader2 As OracleDataReader
+        Dim drReader As OracleDataReader
 
         Try
             With mcmdMate
                 .CommandText = strSQL
                 .Connection = mcnnMate
             End With
-            drReader2 = mcmdMate.ExecuteReader()
+            drReader = mcmdMate.ExecuteReader()
             dtbTable.Clear()
-            dtbTable.Load(drReader2, LoadOption.OverwriteChanges)
+            dtbTable.Load(drReader, LoadOption.OverwriteChanges)
 
         Catch ex As Exception
             gobjCommDB.psbログ出力ERR(gstrPGMID, strSQL, Nothing)
             blnRet = False
         End Try
-        drReader2 = Nothing
+        drReader = Nothing
         Return blnRet
 
     End Function
