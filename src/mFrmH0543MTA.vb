@@ -518,7 +518,6 @@ Partial Public Class mFrmH0543MTA
         gobjCommDB.mstrCSV_Write_Filter = "CSVファイル(*.csv)|*.CSV"
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".CSV"
         gobjCommDB.pfcCSV_Write_Main()
-        Dim strFILE_NAME As String = gobjCommDB.mstrCSV_Write_File_Name
         Dim intRet As Integer = gobjCommDB.mintCSV_Write_Status
 
         ' The status from pfcCSV_Write_Main is 0 when a file was chosen, 1 when no file was given,
@@ -1971,7 +1970,6 @@ Partial Public Class mFrmH0543MTA
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".PDF"
         gobjCommDB.pfcCSV_Write_Main()
 
-        Dim strFILE_NAME As String = gobjCommDB.mstrCSV_Write_File_Name
         Dim intRet As Integer = gobjCommDB.mintCSV_Write_Status
 
         ' Uses the same status codes as the CSV export, but status 0, 1 and 2 show different
